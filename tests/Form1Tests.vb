@@ -1,3 +1,5 @@
+Imports System.Diagnostics
+Imports System.IO
 Imports System.Reflection
 Imports Xunit
 
@@ -28,6 +30,49 @@ Public Class Form1Tests
         Using form As New Form1()
             Dim detect = GetType(Form1).GetMethod("GetOSPlatVerType", BindingFlags.Instance Or BindingFlags.NonPublic)
             Assert.Equal(expected, detect.Invoke(form, Nothing))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("6.0.6000", "EUU_Vista.exe", "EUU_XP.exe")>
+    <InlineData("5.1.2600", "EUU_XP.exe", "EUU_Vista.exe")>
+    Public Sub StartsTheMatchingUpdateUtilityAndEnds(version As String, utility As String, other As String)
+        SetWindows(version, Nothing, Nothing, Nothing)
+        Dim folder = AppDomain.CurrentDomain.BaseDirectory
+        Dim start As New ProcessStartInfo("mono", Path.Combine(folder, "DetectOS.exe"))
+        start.UseShellExecute = False
+        start.RedirectStandardOutput = True
+        Using launcher = Process.Start(start)
+            Dim output = launcher.StandardOutput.ReadToEndAsync()
+            Assert.True(launcher.WaitForExit(30000), "the launcher did not end by itself")
+            Assert.Contains(utility & " started", output.Result)
+            Assert.DoesNotContain(other, output.Result)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RefusesAnUnsupportedWindowsWithAnErrorBoxThenCloses()
+        SetWindows("4.0.1381", Nothing, Nothing, Nothing)
+        Dim boxTitle As String = Nothing
+        Using form As New Form1(), closer As New Timer()
+            Dim osLabel = form.Controls("Label1"), statusLabel = form.Controls("Label2")
+            closer.Interval = 200
+            AddHandler closer.Tick,
+                Sub()
+                    For Each open As Form In Application.OpenForms
+                        If open IsNot form Then
+                            boxTitle = open.Text
+                            open.Close()
+                            Exit For
+                        End If
+                    Next
+                End Sub
+            closer.Start()
+            form.Show()
+            Assert.Equal("Error!", boxTitle)
+            Assert.Equal("Windows NT 4", osLabel.Text)
+            Assert.Equal("Error: Unsupported OS", statusLabel.Text)
+            Assert.True(form.IsDisposed, "the launcher stayed open after the box was dismissed")
         End Using
     End Sub
 
