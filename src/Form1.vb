@@ -290,15 +290,15 @@ Public Class Form1
                                 Case WinPlatform.VER_NT_WORKSTATION
                                     GetOSPlatVerType = "Windows XP"
                                 Case WinPlatform.VER_NT_SERVER
-                                    ' The server branch checks for a GetSystemMetrics(SM_SERVERR2)
-                                    ' value of exactly 1 to decide on R2.
-                                    If GetSystemMetrics(SM_SERVERR2) = 1 Then
+                                    ' GetSystemMetrics(SM_SERVERR2) gives R2's build number, and 0
+                                    ' on any other Server 2003.
+                                    If GetSystemMetrics(SM_SERVERR2) <> 0 Then
                                         GetOSPlatVerType = "Windows Server 2003 R2"
                                     Else
                                         GetOSPlatVerType = "Windows Server 2003"
                                     End If
                                 Case WinPlatform.VER_NT_DOMAIN_CONTROLLER
-                                    If GetSystemMetrics(SM_SERVERR2) = 1 Then
+                                    If GetSystemMetrics(SM_SERVERR2) <> 0 Then
                                         GetOSPlatVerType = "Windows Server 2003 R2 Domain Controller"
                                     Else
                                         GetOSPlatVerType = "Windows Server 2003 Domain Controller"
