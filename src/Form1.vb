@@ -320,9 +320,9 @@ Public Class Form1
                         End If
             End Select
         Catch ex As Exception
-            ' Any exception shows the last Win32 error code and returns an empty string.
+            ' Any exception shows its message and returns an empty string.
             ' Form1_Load then takes the unsupported branch with an empty OS label.
-            System.Windows.Forms.MessageBox.Show(GetLastError.ToString)
+            System.Windows.Forms.MessageBox.Show(ex.Message)
             GetOSPlatVerType = String.Empty
         End Try
     End Function
