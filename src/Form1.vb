@@ -32,7 +32,7 @@ Public Class Form1
 
 
     <System.Runtime.InteropServices.DllImport("kernel32", EntryPoint:="GetVersion")> _
-    Private Shared Function GetVersionAdv() As Integer
+    Private Shared Function GetVersion() As Integer
         ' Retrieves basic version information for the current OS
     End Function
 
@@ -223,7 +223,7 @@ Public Class Form1
             ' Every other platform continues to the GetVersionEx path below.
             intOSPlat = Environment.OSVersion.Platform
             If intOSPlat = 1 Then
-                intRtnValue = GetVersionAdv()
+                intRtnValue = GetVersion()
                 ' The second byte of the result is the minor version: 0, 10 or 90.
                 Select Case (intRtnValue >> 8) And &HFF
                     Case 0
