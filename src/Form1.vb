@@ -118,7 +118,7 @@ Public Class Form1
         Public lpMinimumApplicationAddress As Integer
         Public lpMaximumApplicationAddress As Integer
         Public dwActiveProcessorMask As Integer
-        Public dwNumberOrfProcessors As Integer
+        Public dwNumberOfProcessors As Integer
         Public dwProcessorType As Integer
         Public dwAllocationGranularity As Integer
         Public dwReserved As Integer
