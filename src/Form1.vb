@@ -177,8 +177,8 @@ Public Class Form1
     ' http://msdn.microsoft.com/library/default.asp?url=/library/en-us/sysinfo/winver_12g1.asp
     ' Used to detect the version of Windows NT
     ' Is OS version VER_OS_2K_XP_2K3 or VER_OS_VISTA_LONGHORN?...
-    Public Enum WinPlatform As Byte
-        ' If OSVERSIONINFOEX.wProduktType = VER_NT_WORKSTATION, it's
+    Public Enum WinProductType As Byte
+        ' If OSVERSIONINFOEX.wProductType = VER_NT_WORKSTATION, it's
         ' Windows 2000 Professional, Windows XP (both versions) or Windows Vista (all versions)
         VER_NT_WORKSTATION = 1
         ' or VER_NT_DOMAIN_CONTROLLER, it's Windows 2000 Server family Domain Controller
@@ -249,9 +249,9 @@ Public Class Form1
                             ' Detect Win2k version
                             Select Case oviEX.wProductType
                                     ' version of Windows 2000 Pro
-                                Case WinPlatform.VER_NT_WORKSTATION
+                                Case WinProductType.VER_NT_WORKSTATION
                                     GetOSPlatVerType = "Windows 2000 Pro"
-                                Case WinPlatform.VER_NT_SERVER
+                                Case WinProductType.VER_NT_SERVER
                                     ' The suite bits are tested from Datacenter down to Small
                                     ' Business, so when several bits are set, the first match
                                     ' decides the name.
@@ -264,7 +264,7 @@ Public Class Form1
                                     Else
                                         GetOSPlatVerType = "Windows 2000 Server"
                                     End If
-                                Case WinPlatform.VER_NT_DOMAIN_CONTROLLER
+                                Case WinProductType.VER_NT_DOMAIN_CONTROLLER
                                     If (oviEX.wSuiteMask And WinSuiteMask.VER_SUITE_DATACENTER) = WinSuiteMask.VER_SUITE_DATACENTER Then
                                         GetOSPlatVerType = "Windows 2000 Datacenter Server Domain Controller"
                                     ElseIf (oviEX.wSuiteMask And WinSuiteMask.VER_SUITE_ENTERPRISE) = WinSuiteMask.VER_SUITE_ENTERPRISE Then
@@ -287,9 +287,9 @@ Public Class Form1
                         ' so it gets the XP update tool.
                         Case 2 ' This is either Windows Server 2003 or Windows XP PME
                             Select Case oviEX.wProductType
-                                Case WinPlatform.VER_NT_WORKSTATION
+                                Case WinProductType.VER_NT_WORKSTATION
                                     GetOSPlatVerType = "Windows XP"
-                                Case WinPlatform.VER_NT_SERVER
+                                Case WinProductType.VER_NT_SERVER
                                     ' GetSystemMetrics(SM_SERVERR2) gives R2's build number, and 0
                                     ' on any other Server 2003.
                                     If GetSystemMetrics(SM_SERVERR2) <> 0 Then
@@ -297,7 +297,7 @@ Public Class Form1
                                     Else
                                         GetOSPlatVerType = "Windows Server 2003"
                                     End If
-                                Case WinPlatform.VER_NT_DOMAIN_CONTROLLER
+                                Case WinProductType.VER_NT_DOMAIN_CONTROLLER
                                     If GetSystemMetrics(SM_SERVERR2) <> 0 Then
                                         GetOSPlatVerType = "Windows Server 2003 R2 Domain Controller"
                                     Else
@@ -309,7 +309,7 @@ Public Class Form1
                         ' The minor version is not checked here, so every 6.x workstation is
                         ' reported as "Windows Vista". A non-workstation product type becomes
                         ' "Windows Longhorn", which the launcher rejects.
-                        If oviEX.wProductType = WinPlatform.VER_NT_WORKSTATION Then
+                        If oviEX.wProductType = WinProductType.VER_NT_WORKSTATION Then
                             If (oviEX.wSuiteMask And WinSuiteMask.VER_SUITE_PERSONAL) = WinSuiteMask.VER_SUITE_PERSONAL Then
                                 GetOSPlatVerType = "Windows Vista"
                             Else
