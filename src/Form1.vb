@@ -204,7 +204,6 @@ Public Class Form1
     ''' Changing those strings here stops the matching tool from launching.
     ''' </summary>
     Private Function GetOSPlatVerType() As String
-        Dim intOSPlat As Integer
         Dim ovi As OSVERSIONINFO
         Dim oviEX As OSVERSIONINFOEX
         Dim intRtnValue As Integer
@@ -221,8 +220,7 @@ Public Class Form1
         Try
             ' Environment.OSVersion.Platform is 1 (Win32Windows) only on the 95/98/ME family.
             ' Every other platform continues to the GetVersionEx path below.
-            intOSPlat = Environment.OSVersion.Platform
-            If intOSPlat = 1 Then
+            If Environment.OSVersion.Platform = PlatformID.Win32Windows Then
                 intRtnValue = GetVersion()
                 ' The second byte of the result is the minor version: 0, 10 or 90.
                 Select Case (intRtnValue >> 8) And &HFF
