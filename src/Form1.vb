@@ -204,13 +204,10 @@ Public Class Form1
     ''' Changing those strings here stops the matching tool from launching.
     ''' </summary>
     Private Function GetOSPlatVerType() As String
-        Dim ovi As OSVERSIONINFO
         Dim oviEX As OSVERSIONINFOEX
         Dim intRtnValue As Integer
-        ovi = New OSVERSIONINFO
         oviEX = New OSVERSIONINFOEX
         ' set the structure size
-        ovi.dwOSVersionInfoSize = System.Runtime.InteropServices.Marshal.SizeOf(GetType(OSVERSIONINFO))
         ' GetVersionEx reads dwOSVersionInfoSize to tell which structure it was given, so the size
         ' must be set before the call. Marshal.SizeOf measures the marshalled layout, including
         ' the 128-character szCSDVersion buffer.
