@@ -360,7 +360,7 @@ Public Class Form1
             ' The tool is expected in the launcher's own folder. StartupPath has no trailing
             ' separator, so the "/" is needed. If the launch fails, the timer stops, the error is
             ' shown and the form then closes.
-            Dim retVal As Integer = Microsoft.VisualBasic.Shell(Application.StartupPath & "/EUU_Vista.exe", AppWinStyle.NormalFocus)
+            Microsoft.VisualBasic.Shell(Application.StartupPath & "/EUU_Vista.exe", AppWinStyle.NormalFocus)
         Catch ex As Exception
             Timer1.Enabled = False
             MessageBox.Show("The update utility could not be started: " & ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -379,7 +379,7 @@ Public Class Form1
         Try
             ' The XP tool is also expected next to the launcher. As with Vista, a failed launch
             ' shows the error before the form closes.
-            Dim retVal As Integer = Microsoft.VisualBasic.Shell(Application.StartupPath & "/EUU_XP.exe", AppWinStyle.NormalFocus)
+            Microsoft.VisualBasic.Shell(Application.StartupPath & "/EUU_XP.exe", AppWinStyle.NormalFocus)
         Catch ex As Exception
             Timer2.Enabled = False
             MessageBox.Show("The update utility could not be started: " & ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Error)
